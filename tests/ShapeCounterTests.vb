@@ -1,6 +1,3 @@
-Imports RootPro.RootProCAD
-Imports Xunit
-
 ' The add-in shows WinForms dialogs, so every test lives in this one class and none run at once.
 Public Class ShapeCounterTests
 
