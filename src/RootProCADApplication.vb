@@ -50,13 +50,13 @@ Public NotInheritable Class RootProCADApplication
     ''' </summary>
     Private commandName1 As String = "選択図形の数"
     Private commandName2 As String = "図面データ中の図形の数"
-    Private commandResistName As String = "ShapeCounterCS"
+    Private commandRegisterName As String = "ShapeCounterCS"
     ''' <summary>
     ''' These IDs link the parameter groups created at startup to the lookups in
     ''' command_ParameterChanged, so they must stay distinct.
     ''' </summary>
-    Private palamId0 As Integer = 0
-    Private palamId1 As Integer = 1
+    Private modeParamId As Integer = 0
+    Private shapeParamId As Integer = 1
 
     '図形の数を保持する変数の定義
     Private pointMarkerShapeCount As Long = 0
@@ -103,14 +103,14 @@ Public NotInheritable Class RootProCADApplication
         CommandManager.AddMacroCommand(commandName2, macro2)
 
         'コマンドの登録
-        Dim com As Command = CommandManager.AddCommand(commandResistName)
+        Dim com As Command = CommandManager.AddCommand(commandRegisterName)
         'コマンド名の前につく名称を変更する。
         com.Name = commandName1
         'パラメータ
         With com.ParameterGroups
             '選択モード
             Dim group0 As CommandParameterGroup = .Add( _
-                    ParameterItemType.ListParameterItem, palamId0, "出力先")
+                    ParameterItemType.ListParameterItem, modeParamId, "出力先")
             ' The group is created with a list item as its first item, which is why Items(0) is
             ' cast.
             Dim item0 As ListParameterItem = _
@@ -122,7 +122,7 @@ Public NotInheritable Class RootProCADApplication
 
             '選択された図形
             Dim group1 As CommandParameterGroup = .Add( _
-                    ParameterItemType.ShapeGroupParameterItem, palamId1, "図形")
+                    ParameterItemType.ShapeGroupParameterItem, shapeParamId, "図形")
         End With
 
         'コマンドの操作時に呼ばれるイベントの定義
@@ -141,7 +141,7 @@ Public NotInheritable Class RootProCADApplication
         CommandManager.RemoveMacroCommand(AddressOf MacroCommand1)
         CommandManager.RemoveMacroCommand(AddressOf MacroCommand2)
         ' This removes the command by the same name it was added under at startup.
-        CommandManager.RemoveCommand(commandResistName)
+        CommandManager.RemoveCommand(commandRegisterName)
     End Sub
 
     ''' <summary>
@@ -150,7 +150,7 @@ Public NotInheritable Class RootProCADApplication
     Private Sub MacroCommand1()
         ' This only starts the registered command. Counting happens later in
         ' command_ParameterChanged once shapes are selected.
-        CommandManager.ExecuteCommand(commandResistName)
+        CommandManager.ExecuteCommand(commandRegisterName)
     End Sub
 
     ''' <summary>
@@ -175,7 +175,7 @@ Public NotInheritable Class RootProCADApplication
         Dim param As ParameterItem = com.GetParameterItemByID(paramID)
 
         '図形が選択された時の処理
-        If paramID = palamId1 AndAlso _
+        If paramID = shapeParamId AndAlso _
             param.ParameterType = ParameterItemType.ShapeGroupParameterItem Then
 
             ' The wait cursor is set before counting because large selections may take a while.
@@ -202,7 +202,7 @@ Public NotInheritable Class RootProCADApplication
 
             '結果の出力モードを取得する
             Dim mode As Integer = 0
-            Dim paramMode As Command.ParameterItem = com.GetParameterItemByID(palamId0)
+            Dim paramMode As Command.ParameterItem = com.GetParameterItemByID(modeParamId)
             If paramMode.ParameterType = _
                             ParameterItemType.ListParameterItem Then
                 Dim item As ListParameterItem = CType(paramMode, ListParameterItem)
