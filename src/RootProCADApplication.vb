@@ -115,13 +115,12 @@ Public NotInheritable Class RootProCADApplication
             ' cast.
             Dim item0 As ListParameterItem = _
                 CType(group0.Items(0), ListParameterItem)
-            Dim list0() As String = New String() {"ファイル", "クリップボード"}
-            item0.Items = list0
+            item0.Items = New String() {"ファイル", "クリップボード"}
             ' Index 0 is the file, which is the same meaning as mode 0 in OutShapeCount.
             item0.SelectedIndex = 0 'デフォルト:"ファイル"
 
             '選択された図形
-            Dim group1 As CommandParameterGroup = .Add( _
+            .Add( _
                     ParameterItemType.ShapeGroupParameterItem, shapeParamId, "図形")
         End With
 
@@ -190,14 +189,7 @@ Public NotInheritable Class RootProCADApplication
             ' An empty selection skips the loop, and a list of all zero counts is still written.
             Dim max As Integer = tempSels.Count
             For j As Integer = 0 To max - 1
-                Dim shape1 As Shape
-                Dim layout1 As Layout
-                With tempSels(j)
-                    layout1 = .Layout
-                    shape1 = .Shape
-                End With
-
-                CountupShape(shape1)
+                CountupShape(tempSels(j).Shape)
             Next j
 
             '結果の出力モードを取得する
