@@ -226,9 +226,9 @@ Public NotInheritable Class RootProCADApplication
         ' Cancel or closing the box exits before anything is counted.
         Dim mode As Integer = 0
         Dim message As String = "現在の図面にある図形の数をファイルに出力します。" + _
-            Chr(10) + _
+            vbLf + _
             "「はい」をクリックするとファイルに保存します。" + _
-            Chr(10) + _
+            vbLf + _
             "「いいえ」をクリックするとクリップボードに出力します。"
         ' Yes (file) is the default button.
         result = MessageBox.Show(message, "RootPro CAD API Sample", _
@@ -328,7 +328,7 @@ Public NotInheritable Class RootProCADApplication
             'をする
 
             MessageBox.Show( _
-                "クリップボードに図形の数を出力しました。" + Chr(10) + _
+                "クリップボードに図形の数を出力しました。" + vbLf + _
                 "結果は「エクセル」や「メモ帳」で [貼り付け] をすると確認できます。")
 
         End If
