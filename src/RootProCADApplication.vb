@@ -59,11 +59,9 @@ Public NotInheritable Class RootProCADApplication
     Private shapeParamId As Integer = 1
 
     '図形の数を保持する変数の定義
+    ' Counters are Long fields shared by both commands. They are valid only between
+    ' ClearShapeCount and OutShapeCount of one run.
     Private pointMarkerShapeCount As Long = 0
-    ''' <summary>
-    ''' Counters are Long fields shared by both commands. They are valid only between
-    ''' ClearShapeCount and OutShapeCount of one run.
-    ''' </summary>
     Private lineShapeCount As Long = 0
     Private polylineShapeCount As Long = 0
     Private circleShapeCount As Long = 0
@@ -433,8 +431,8 @@ Public NotInheritable Class RootProCADApplication
 
     ''' <summary>
     '''図形数を求めたリストを出力する
-    '''<param name="separatorText">区切り文字</param>
     ''' </summary>
+    '''<param name="separatorText">区切り文字</param>
     Private Function GetShapeCountText( _
                 ByVal separatorText As String) As String
         ' Builds the label, separator and count table. The separator is "," for the file and a tab
