@@ -76,7 +76,7 @@ Module Program
                     For Each word As String In (If(Console.ReadLine(), "")).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
                         Dim number As Integer
                         If Integer.TryParse(word, number) AndAlso number >= 1 AndAlso number <= shapes.Count Then
-                            selection.Add(New SelectedShape(New Layout(), shapes(number - 1)))
+                            selection.Add(New SelectedShape(shapes(number - 1)))
                         End If
                     Next
                 End If

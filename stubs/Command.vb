@@ -119,12 +119,9 @@ Namespace RootPro.RootProCAD
 
     Public Class SelectedShape
 
-        Public ReadOnly Property Layout As Layout
-
         Public ReadOnly Property Shape As Shape
 
-        Public Sub New(ByVal layout As Layout, ByVal shape As Shape)
-            Me.Layout = layout
+        Public Sub New(ByVal shape As Shape)
             Me.Shape = shape
         End Sub
 

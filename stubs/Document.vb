@@ -25,9 +25,6 @@ Namespace RootPro.RootProCAD
 
     End Class
 
-    Public Class Layout
-    End Class
-
     Public MustInherit Class Shape
     End Class
 

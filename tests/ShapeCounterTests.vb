@@ -89,7 +89,7 @@ Public Class ShapeCounterTests
         Assert.Same(com, manager.RunningCommand)
         Dim shapes As SelectedShapeCollection = CType(com.GetParameterItemByID(1), ShapeGroupParameterItem).SelectedShapes
         shapes.Clear()
-        shapes.AddRange(selected.Select(Function(s) New SelectedShape(New Layout(), s)))
+        shapes.AddRange(selected.Select(Function(s) New SelectedShape(s)))
         Return RunAnswering(Sub() manager.ChangeParameter(1), answers)
     End Function
 
