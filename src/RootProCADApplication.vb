@@ -118,8 +118,7 @@ Public NotInheritable Class RootProCADApplication
             item0.SelectedIndex = 0 'デフォルト:"ファイル"
 
             '選択された図形
-            .Add( _
-                    ParameterItemType.ShapeGroupParameterItem, shapeParamId, "図形")
+            .Add(ParameterItemType.ShapeGroupParameterItem, shapeParamId, "図形")
         End With
 
         'コマンドの操作時に呼ばれるイベントの定義
